@@ -43,8 +43,7 @@ Public Class FiscalPrintTests
 	End Function
 
 	Private Shared Function Reply(ByVal fp As FiscalPrint.fiscalprint) As String
-		Dim dom As New MSXML2.DOMDocument60()
-		fp.setDOM(dom)
+		fp.setDOM(New MSXML2.DOMDocument60())
 		Assert.Equal(1, Raised(fp))
 		Return fp.getDOM(Nothing).xml
 	End Function

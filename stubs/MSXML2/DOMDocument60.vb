@@ -6,7 +6,6 @@ Public Class DOMDocument60
 
 	' Text that is empty or not well formed leaves an empty document and returns False.
 	Public Function loadXML(ByVal bstrXML As String) As Boolean
-		document = New XmlDocument()
 		Try
 			document.LoadXml(bstrXML)
 			Return True
