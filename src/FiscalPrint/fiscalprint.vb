@@ -72,6 +72,9 @@ Public Class fiscalprint
 		If XMLHttpRequest IsNot Nothing Then
 			XMLHttpRequest = Nothing
 		End If
+		If Timer1 IsNot Nothing Then
+			Timer1.Dispose()
+		End If
 		Timer1 = New System.Windows.Forms.Timer()
 		Timer1.Interval = 1
 		cnt_timeout = 0
